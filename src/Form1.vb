@@ -69,6 +69,7 @@ Public Class Form1
         ' Choosing a target company needs a licence level above 1. At level 1 the handler below
         ' never switches the connection.
         ComboBox_Importuj_Do_Firmy.Enabled = _Licencja_WersjaNr > 1
+        ComboBox_Importuj_Do_Firmy.Visible = ComboBox_Importuj_Do_Firmy.Enabled : Label2.Visible = ComboBox_Importuj_Do_Firmy.Enabled
         If _Licencja_WersjaNr > 1 Then SS_Dolny.Items.Add("", My.Resources.KONFIGURACJA_16x16, AddressOf Konfiguracja_Call)
         ' Levels 2 to 998 cap the list. Only databases for which Sprawdz_Licencje_Bazy returns
         ' False are added, and listing stops after _Licencja_WersjaNr of them, so level 3 shows at
