@@ -15,6 +15,12 @@ Public Class Testy_Programu
         ' Without a licence the company list and the settings button stay closed.
         Assert.False(f.ComboBox_Importuj_Do_Firmy.Visible)
         Assert.Equal(1, f.SS_Dolny.Items.Count)
+        ' The buttons change colour under the mouse.
+        Dim kolor As Drawing.Color = f.Button_Wczytaj.BackColor
+        Na_Ekranie(Sub() GetType(Control).GetMethod("OnMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Button_Wczytaj, {EventArgs.Empty}))
+        Assert.NotEqual(kolor, f.Button_Wczytaj.BackColor)
+        Na_Ekranie(Sub() GetType(Control).GetMethod("OnMouseLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Button_Wczytaj, {EventArgs.Empty}))
+        Assert.Equal(kolor, f.Button_Wczytaj.BackColor)
 
         JK_CDNXL.GidFirma_XL = 0
         Start("Nazwa firmy", "Nieznana")
