@@ -203,7 +203,8 @@ Public Class Form1
         JK_Bibliotekax_4.module_jk_progres.JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
         Try
             Dim e As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
-            Dim sr As IO.StreamReader = New IO.StreamReader(OpenFileDialog1.FileName)
+            ' A file that declares the Windows-1250 code page in its first line is read with it, any other as UTF-8.
+            Dim sr As IO.StreamReader = New IO.StreamReader(OpenFileDialog1.FileName, If(InStr(IO.File.ReadLines(OpenFileDialog1.FileName).FirstOrDefault, "windows-1250", CompareMethod.Text) > 0, e, System.Text.Encoding.UTF8))
             Try
 
                 Dim tekst As String = sr.ReadToEnd
@@ -289,7 +290,7 @@ Public Class Form1
                                                                 FakturyWiersz(2) = MIASTO_KOD_POCZTOWY 'kod pocztowy
                                                                 i += 1
                                                                 MIASTO_KOD_POCZTOWY = Mid(wartosc1.Trim, 7).Trim 'miasto
-                                                                MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim, " ")).Trim
+                                                                MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim & " ", " ")).Trim
                                                                 FakturyWiersz(3) = MIASTO_KOD_POCZTOWY 'miasto
                                                                 i += 1
                                                                 Dim ulica As String = MIASTO_KOD_POCZTOWY
@@ -356,7 +357,7 @@ Public Class Form1
                                                                     FakturyWiersz(2) = MIASTO_KOD_POCZTOWY 'kod pocztowy
                                                                     i += 1
                                                                     MIASTO_KOD_POCZTOWY = Mid(wartosc1.Trim, 7).Trim 'miasto
-                                                                    MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim, " ")).Trim
+                                                                    MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim & " ", " ")).Trim
                                                                     FakturyWiersz(3) = MIASTO_KOD_POCZTOWY 'miasto
                                                                     i += 1
                                                                     Dim ulica As String = MIASTO_KOD_POCZTOWY
@@ -528,7 +529,7 @@ Public Class Form1
                         Exit Do
                     End If
                 Loop
-                If blad = True Then JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres) : Exit Sub
+                If blad = True Then JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres) : sr.Close() : Exit Sub
 
                 ' The count includes rows in which every field was skipped.
                 Button_Zapisz.Text = "Rozpocznij import, liczba faktur: " & liczba_faktur

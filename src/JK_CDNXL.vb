@@ -27,43 +27,45 @@ Module JK_CDNXL
     Public Function JK_XLDodajDoRejestruVAT() As Integer
         Dim TraNag_row As ArrayList = Nothing
         If LogowanieAutomatyczne_XL() Then
-            For Each TraNag_row In tbl_Faktury
-                Dim _Nie_Dodawaj As Boolean = False
-                ' When the checkbox is on, rows whose tax ID is empty or "BRAK" are skipped.
-                ' Spaces and dashes are removed before the check.
-                If Form1.CheckBox_PonijajBezNIPu.Checked = True And (TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim = "" Or TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper = "BRAK") Then
-                    _Nie_Dodawaj = True
-                End If
-                If _Nie_Dodawaj = False Then
-                    ' Appending "" turns a Nothing document number into an empty string.
-                    Form_Status_Dodaj_Opis("#NRozpoczynam dodawanie nowego dokumentu (" + (TraNag_row(5) & "").ToString + ")...", False)
-                    Dim _GIDNumer As Integer = JK_XLOddajKontrahenta(TraNag_row)
-                    ' -1 comes only from an exception while creating the counterparty. Every other
-                    ' value is treated as a usable GIDNumer.
-                    If Not _GIDNumer = -1 Then 'brak kontrahenta lub błąd zakładania
-                        Form_Status_Dodaj_Opis("Wybrany kontrahent: " + Kontrahent_Akronim, False)
-                        Dim Wynik2 As Integer = JK_XLDodajDokumentRejestruVAT(TraNag_row)
-                        If Wynik2 > -1 Then
-                            ' Item failures are only logged. This function returns Wynik, which
-                            ' stays True, so the document always goes on to closing.
-                            If JK_XLDodajPozycjeDokumentRejestruVAT(IDDokumentu, TraNag_row) Then
-                                ' A document that fails to close is deleted so that no half-built
-                                ' document is left behind.
-                                If Not JK_XLZamknijDokumentRejestruVAT() Then
+            Try
+                For Each TraNag_row In tbl_Faktury
+                    Dim _Nie_Dodawaj As Boolean = False
+                    ' When the checkbox is on, rows whose tax ID is empty or "BRAK" are skipped.
+                    ' Spaces and dashes are removed before the check.
+                    If Form1.CheckBox_PonijajBezNIPu.Checked = True And (TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim = "" Or TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper = "BRAK") Then
+                        _Nie_Dodawaj = True
+                    End If
+                    If _Nie_Dodawaj = False Then
+                        ' Appending "" turns a Nothing document number into an empty string.
+                        Form_Status_Dodaj_Opis("#NRozpoczynam dodawanie nowego dokumentu (" + (TraNag_row(5) & "").ToString + ")...", False)
+                        Dim _GIDNumer As Integer = JK_XLOddajKontrahenta(TraNag_row)
+                        ' -1 comes from a counterparty that could not be created. Every other value is
+                        ' treated as a usable GIDNumer.
+                        If Not _GIDNumer = -1 Then 'brak kontrahenta lub błąd zakładania
+                            Form_Status_Dodaj_Opis("Wybrany kontrahent: " + Kontrahent_Akronim, False)
+                            Dim Wynik2 As Integer = JK_XLDodajDokumentRejestruVAT(TraNag_row)
+                            If Wynik_XL = 0 Then
+                                ' A document whose VAT line or item fails is deleted, not closed.
+                                If JK_XLDodajPozycjeDokumentRejestruVAT(IDDokumentu, TraNag_row) Then
+                                    ' A document that fails to close is deleted so that no half-built
+                                    ' document is left behind.
+                                    If Not JK_XLZamknijDokumentRejestruVAT() Then
+                                        JK_XLKasujDokumentRejestruVAT(IDDokumentu)
+                                    End If
+                                Else
                                     JK_XLKasujDokumentRejestruVAT(IDDokumentu)
                                 End If
                             Else
+                                Form_Status_Dodaj_Opis("#CBłąd: " & (Wynik2 * -1), False)
                                 JK_XLKasujDokumentRejestruVAT(IDDokumentu)
                             End If
-                        Else
-                            Form_Status_Dodaj_Opis("#CBłąd: " & (Wynik2 * -1), False)
-                            JK_XLKasujDokumentRejestruVAT(IDDokumentu)
                         End If
                     End If
-                End If
-            Next
-            ' Logout runs only when login succeeded, and only after all rows are processed.
-            Wyloguj_XL()
+                Next
+            Finally
+                ' Logout runs only when login succeeded, after all rows, also when a row throws.
+                Wyloguj_XL()
+            End Try
         End If
         ' The result is always 0. Per-document outcomes are only reported through status messages.
         Return 0
@@ -108,12 +110,15 @@ Module JK_CDNXL
             If pom_tab_TraNag_row.Count >= 16 Then
                 _Czy_Korekta = IIf(CDbl(pom_tab_TraNag_row(15)(0).ToString.Replace(".", ",")) < 0, True, _Czy_Korekta)
             End If
-            If pom_tab_TraNag_row.Count >= 18 Then
+            If pom_tab_TraNag_row.Count >= 17 Then
                 _Czy_Korekta = IIf(CDbl(pom_tab_TraNag_row(16)(0).ToString.Replace(".", ",")) < 0, True, _Czy_Korekta)
             End If
-            If pom_tab_TraNag_row.Count >= 19 Then
+            If pom_tab_TraNag_row.Count >= 18 Then
                 _Czy_Korekta = IIf(CDbl(pom_tab_TraNag_row(17)(0).ToString.Replace(".", ",")) < 0, True, _Czy_Korekta)
             End If
+            For i As Integer = 18 To pom_tab_TraNag_row.Count - 1
+                _Czy_Korekta = IIf(CDbl(pom_tab_TraNag_row(i)(0).ToString.Replace(".", ",")) < 0, True, _Czy_Korekta)
+            Next
 
             ' _JestPlusemDokument is never changed from True, so only 2033 or 2041 is chosen.
             .Typ = IIf(_Czy_Korekta = False, IIf(_JestPlusemDokument = True, 2033, 1521), IIf(_JestPlusemDokument = True, 2041, 1529)) 'ZF=2041; ZS=2033; 
@@ -150,7 +155,7 @@ Module JK_CDNXL
         If Wynik_XL = 0 Then
         Else
             Form_Status_Dodaj_Opis("#C...błąd dodawania dokumentu do rejestru VAT!", False)
-            ' The API code is returned negated. The caller treats anything above -1 as success.
+            ' The API code is returned negated. The caller tells success by Wynik_XL = 0.
             Return Wynik_XL * -1
         End If
         Form_Status_Dodaj_Opis("...dodano dokument do rejestru VAT.", False)
@@ -224,29 +229,30 @@ Module JK_CDNXL
         Dim Wynik As Boolean = True
 
         ' Entries 8 and 9 are always read, so each row needs at least 10 entries. Each later
-        ' net/VAT pair is read only when the row is long enough to hold its net entry.
+        ' net/VAT pair is read only when the row is long enough to hold its net entry. A line
+        ' that fails makes the result False, and the caller then deletes the document.
         If Not pom_tab_TraNag_row(8)(0).ToString.Replace(".", ",") = 0 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(8)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(9)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(8)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(8)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(9)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(8)(1).ToString, pom_tab_TraNag_row(7))
         End If
         If pom_tab_TraNag_row.Count > 10 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(10)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(11)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(10)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(10)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(11)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(10)(1).ToString, pom_tab_TraNag_row(7))
         End If
         If pom_tab_TraNag_row.Count > 12 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(12)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(13)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(12)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(12)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(13)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(12)(1).ToString, pom_tab_TraNag_row(7))
         End If
 
         If pom_tab_TraNag_row.Count > 14 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(14)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(15)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(14)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(14)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(15)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(14)(1).ToString, pom_tab_TraNag_row(7))
         End If
 
         If pom_tab_TraNag_row.Count > 16 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(16)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(17)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(16)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(16)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(17)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(16)(1).ToString, pom_tab_TraNag_row(7))
         End If
         If pom_tab_TraNag_row.Count > 18 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(18)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(19)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(18)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(18)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(19)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(18)(1).ToString, pom_tab_TraNag_row(7))
         End If
         If pom_tab_TraNag_row.Count > 20 Then
-            dodaj_Poz(GIDNumer, pom_tab_TraNag_row(20)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(21)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(20)(1).ToString, pom_tab_TraNag_row(7))
+            Wynik = Wynik And dodaj_Poz(GIDNumer, pom_tab_TraNag_row(20)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(21)(0).ToString.Replace(".", ","), pom_tab_TraNag_row(20)(1).ToString, pom_tab_TraNag_row(7))
         End If
 
         Return Wynik
@@ -387,7 +393,7 @@ Module JK_CDNXL
         If IsNothing(_Kontrahent_NIP) Then _Kontrahent_NIP = ""
         ' An empty or "BRAK" tax ID looks up the shared "!INCYDENTALNY" card. Otherwise the lookup
         ' is by firm and tax ID, with single quotes doubled for the SQL literal.
-        Dim tbl As DataTable = Tabela_Select("Knt_Akronim, Knt_Nazwa1, Knt_GIDNumer, Knt_GIDTyp", "CDN.KntKarty", IIf(_Kontrahent_NIP.ToUpper.Trim = "BRAK" Or _Kontrahent_NIP.ToUpper.Trim = "", " rtrim(Knt_Akronim) = '!INCYDENTALNY'", "Knt_GIDFirma = " & GidFirma_XL & " and Knt_Nip='" + _Kontrahent_NIP.Replace("'", "''") + "'"), "", False, 0)
+        Dim tbl As DataTable = Tabela_Select("Knt_Akronim, Knt_Nazwa1, Knt_GIDNumer, Knt_GIDTyp, Knt_LimitTerminowy, Knt_MaxLimitWart, Knt_MaxDniPoTerminie", "CDN.KntKarty", IIf(_Kontrahent_NIP.ToUpper.Trim = "BRAK" Or _Kontrahent_NIP.ToUpper.Trim = "", " rtrim(Knt_Akronim) = '!INCYDENTALNY'", "Knt_GIDFirma = " & GidFirma_XL & " and Knt_Nip='" + _Kontrahent_NIP.Replace("'", "''") + "'"), "", False, 0)
         ' When several cards share a tax ID, only the first returned row is used.
         If tbl.Rows.Count > 0 Then
             Form_Status_Dodaj_Opis("...kontrahent znaleziony.", False)
@@ -405,10 +411,10 @@ Module JK_CDNXL
                 XLModyfikacjaKntSQLInfo.GIDNumer = tbl.Rows(0)("Knt_GIDNumer")
                 XLModyfikacjaKntSQLInfo.GIDTyp = tbl.Rows(0)("Knt_GIDTyp")
                 ' When enabled, an existing card gets the same three limit values that new cards
-                ' get in JK_XLDodajKontrahenta. Each field is set only if the previous change
-                ' succeeded.
+                ' get in JK_XLDodajKontrahenta, unless the card already holds all three. Each field
+                ' is set only if the previous change succeeded.
                 If UstawiajLimit Then
-                    If Not CDbl(XLModyfikacjaKntSQLInfo.Wartosc) = 0 And Not XLModyfikacjaKntSQLInfo.Wartosc = "999999999" And Not CDbl(XLModyfikacjaKntSQLInfo.Wartosc) = 999 Then
+                    If Not CDbl(JK_Null(tbl.Rows(0)("Knt_LimitTerminowy"), 0)) = 0 Or Not CDbl(JK_Null(tbl.Rows(0)("Knt_MaxLimitWart"), 0)) = 999999999 Or Not CDbl(JK_Null(tbl.Rows(0)("Knt_MaxDniPoTerminie"), 0)) = 999 Then
                         Form_Status_Dodaj_Opis("...otwieram kontrahenta...", False)
                         Dim _Wynik_Otwarcia As Integer = XLOtworzKontrahentaSQL(Sesja_XL, XLModyfikacjaKntSQLInfo)
                         If _Wynik_Otwarcia = 0 Then
@@ -513,9 +519,10 @@ Module JK_CDNXL
             End With
 
             Dim Wynik As Integer = XLNowyKontrahent(Sesja_XL, _ID_Kontrahenta, XLKontrahentInfo)
+            If Not Wynik = 0 Then Form_Status_Dodaj_Opis("#C...błąd zakładania kontrahenta! " & Wynik, False) : Return -1
             Form_Status_Dodaj_Opis("#PDodano kontrahenta: [" & XLKontrahentInfo.Akronim & "] " & XLKontrahentInfo.Nazwa1, False)
-            ' _ID_Kontrahenta is filled by XLNowyKontrahent. -1 is returned only when an exception
-            ' is thrown.
+            ' _ID_Kontrahenta is filled by XLNowyKontrahent. -1 is returned when the API refuses the
+            ' card or an exception is thrown.
             Return _ID_Kontrahenta
         Catch ex As Exception
             Form_Status_Dodaj_Opis("#C...błąd zakładania kontrahenta! " + ex.Message, False)

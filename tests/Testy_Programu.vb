@@ -42,6 +42,12 @@ Public Class Testy_Programu
         w = JK_CDNXL.tbl_Faktury(1)
         Assert.Equal("2026-11-10", w(6))
         Assert.Equal(New Object() {"200.00", "ASORT_WLASNY"}, w(8))
+        ' A file that declares the Windows-1250 code page keeps its Polish letters.
+        Dim p As String = Path.Combine(XL, "cp1250.xml")
+        File.WriteAllText(p, "<?xml version=""1.0"" encoding=""windows-1250""?><JPK><SprzedazWiersz typ=""G""><NrKontrahenta>1</NrKontrahenta>" &
+                          "<NazwaKontrahenta>Zakład Łódź</NazwaKontrahenta></SprzedazWiersz></JPK>", Text.Encoding.GetEncoding(1250))
+        Wczytaj(f, p)
+        Assert.Equal("Zakład Łódź", JK_CDNXL.tbl_Faktury(0)(1))
     End Sub
 
     <Fact>
@@ -165,6 +171,8 @@ Public Class Testy_Programu
         Assert.Equal(New Object() {"TOWAR", "ASORT_HANDLOWY", "300.5", 0L}, el.Rows(0).ItemArray)
         Assert.Equal(New Object() {"VAT", DBNull.Value, DBNull.Value, 2300L}, el.Rows(1).ItemArray)
         Assert.Equal("KOWALSKI", Zapytaj("Dok_Akronim", "CDN.XLDokumenty").Rows(0)(0))
+        ' The found card gets the limits of a new card.
+        Assert.Equal(New Object() {0L, "999999999", 999L}, Zapytaj("Knt_LimitTerminowy, Knt_MaxLimitWart, Knt_MaxDniPoTerminie", "CDN.KntKarty", "Knt_Akronim = 'KOWALSKI'").Rows(0).ItemArray)
     End Sub
 
     <Fact>
@@ -173,8 +181,11 @@ Public Class Testy_Programu
         Dim nazwa As String = New String("A"c, 50) & New String("B"c, 50) & New String("C"c, 20)
         Wczytaj_Wiersze(f, "", "<NrKontrahenta>PL 111-222-33-44</NrKontrahenta><NazwaKontrahenta>" & nazwa & "</NazwaKontrahenta><K_19>10</K_19><K_20>2.30</K_20>",
                         "<NrKontrahenta>1112223344</NrKontrahenta><NazwaKontrahenta>Inna</NazwaKontrahenta><K_19>10</K_19><K_20>2.30</K_20>",
-                        "<NrKontrahenta>-</NrKontrahenta><K_19>10</K_19><K_20>2.30</K_20>")
+                        "<NrKontrahenta>-</NrKontrahenta><K_19>10</K_19><K_20>2.30</K_20>",
+                        "<NrKontrahenta>XXKOWALSKI</NrKontrahenta><K_19>10</K_19><K_20>2.30</K_20>")
         Importuj(f)
+        ' A card that the API refuses (its acronym is taken) gets no document.
+        Assert.Contains("...błąd zakładania kontrahenta! 5", Status)
         Dim knt As DataTable = Zapytaj("Knt_Akronim, Knt_Nazwa1, Knt_Nazwa2, Knt_Nazwa3", "CDN.KntKarty", "Knt_Nip = '1112223344'")
         Assert.Equal(New Object() {"1112223344", New String("A"c, 50), New String("B"c, 50), New String("C"c, 20)}, knt.Rows.Cast(Of DataRow).Single.ItemArray)
         Assert.Equal(New Object() {"1112223344", "1112223344", "!INCYDENTALNY"}, Zapytaj("Dok_Akronim", "CDN.XLDokumenty").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
@@ -187,6 +198,9 @@ Public Class Testy_Programu
         Importuj(f)
         Assert.Empty(Zapytaj("Dok_Id", "CDN.XLDokumenty").Rows)
         Assert.Contains("Błąd: Nie można zatwierdzić dokumentu bez elementów" & vbLf & "...kasowanie dokumentu VAT..." & vbLf & "Skasowano błędny dokument.", Status)
+        ' A VAT line that the API refuses fails the document, which the import then deletes.
+        Dim w As New ArrayList From {"1", "", "", "", "", "1", "2026-11-02", "2026-11-02", New Object() {"100", ""}, New Object() {"23", ""}}
+        Na_Ekranie(Sub() Assert.False(JK_CDNXL.JK_XLDodajPozycjeDokumentRejestruVAT(0, w)))
     End Sub
 
     <Fact>
