@@ -208,13 +208,13 @@ Public Class Form1
             Try
 
                 Dim tekst As String = sr.ReadToEnd
-                Dim tekst2 As String
-                Dim dwupunkt As Integer
+                Dim tekst_wiersza As String
+                Dim koniec_wiersza As Integer
                 Dim analiza As String = Rejestr_Odczytaj("Typ kodowania adresu", False).ToString.Trim
                 ' This is decided once for the whole file. If any "<tns:" appears, every tag is
                 ' searched with the tns: prefix, otherwise with no prefix.
                 Dim czyZawierastns As Boolean = InStr(tekst, "<tns:") > 0
-                Dim iii As Integer = 0
+                Dim nr_wiersza As Integer = 0
                 Do While True
                     Dim FakturyWiersz As New ArrayList
                     ' The fixed slots 0–7 must exist before any tax amount is appended, so amounts
@@ -224,8 +224,8 @@ Public Class Form1
                     Next
 
                     Dim TblTekst As New ArrayList
-                    iii += 1
-                    JK_Progres.Label.Text = "Wczytywanie faktur: " & iii
+                    nr_wiersza += 1
+                    JK_Progres.Label.Text = "Wczytywanie faktur: " & nr_wiersza
 
                     ' Drops everything up to and including the next opening row tag. When no such
                     ' tag remains, InStr gives 0 and the text is not emptied; the loop then ends
@@ -234,29 +234,29 @@ Public Class Form1
                     If tekst <> "" Then
                         Try
                             My.Application.DoEvents()
-                            dwupunkt = InStr(tekst, IIf(czyZawierastns, "</tns:", "</") & "SprzedazWiersz>") - 1
+                            koniec_wiersza = InStr(tekst, IIf(czyZawierastns, "</tns:", "</") & "SprzedazWiersz>") - 1
                             ' A missing closing tag, or one at the very start, ends the reading
                             ' without an error.
-                            If dwupunkt <= 0 Then Exit Do
-                            tekst2 = Mid(tekst, 1, dwupunkt).Trim
-                            tekst = Mid(tekst, dwupunkt + Len(IIf(czyZawierastns, "</tns:", "</") & "SprzedazWiersz>")).Trim
+                            If koniec_wiersza <= 0 Then Exit Do
+                            tekst_wiersza = Mid(tekst, 1, koniec_wiersza).Trim
+                            tekst = Mid(tekst, koniec_wiersza + Len(IIf(czyZawierastns, "</tns:", "</") & "SprzedazWiersz>")).Trim
                             Do While True
-                                Dim dwupunkt2 As Integer = InStr(tekst2, IIf(czyZawierastns, "<tns:", "<"))
+                                Dim poczatek_pola As Integer = InStr(tekst_wiersza, IIf(czyZawierastns, "<tns:", "<"))
 
-                                If dwupunkt2 > 0 Then
-                                    tekst2 = Mid(tekst2, dwupunkt2 + Len(IIf(czyZawierastns, "<tns:", "<")))
-                                    Dim dwupunkt3 As Integer = InStr(tekst2, ">")
+                                If poczatek_pola > 0 Then
+                                    tekst_wiersza = Mid(tekst_wiersza, poczatek_pola + Len(IIf(czyZawierastns, "<tns:", "<")))
+                                    Dim koniec_nazwy As Integer = InStr(tekst_wiersza, ">")
                                     ' The element name keeps any attributes, which is why the K_
                                     ' cases below match strings such as K_15
                                     ' avista="ASORT_WLASNY". A missing ">" makes Mid fail, and
                                     ' that is reported as a decoding error.
-                                    Dim pole As String = Mid(tekst2, 1, dwupunkt3 - 1).Trim
-                                    Dim wartosc As String = Mid(tekst2, dwupunkt3 + 1).Trim
-                                    Dim wartosc_dekodowana As Object = InStr(wartosc, IIf(czyZawierastns, "</tns:", "</"))
+                                    Dim pole As String = Mid(tekst_wiersza, 1, koniec_nazwy - 1).Trim
+                                    Dim wartosc As String = Mid(tekst_wiersza, koniec_nazwy + 1).Trim
+                                    Dim koniec_wartosci As Integer = InStr(wartosc, IIf(czyZawierastns, "</tns:", "</"))
                                     ' Position 1 means an empty element and 0 means no closing
                                     ' tag. In both cases the field is skipped and its slot is left
                                     ' as it was.
-                                    If wartosc_dekodowana > 1 Then
+                                    If koniec_wartosci > 1 Then
                                         wartosc = Mid(wartosc, 1, InStr(wartosc, IIf(czyZawierastns, "</tns:", "</")) - 1).Trim
                                         'czasem dane są w postaci <![CDATA[wartość]]>
                                         If InStr(wartosc, "<![CDATA[") > 0 Then
@@ -293,10 +293,10 @@ Public Class Form1
                                                                 MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim & " ", " ")).Trim
                                                                 FakturyWiersz(3) = MIASTO_KOD_POCZTOWY 'miasto
                                                                 i += 1
-                                                                Dim ulica As String = MIASTO_KOD_POCZTOWY
+                                                                Dim miasto As String = MIASTO_KOD_POCZTOWY
                                                                 ' The rest of the address starts after the first
                                                                 ' occurrence of the city text in the whole address.
-                                                                MIASTO_KOD_POCZTOWY = Mid(wartosc1, InStr(wartosc1, ulica) + ulica.Length).Trim 'reszta numer domu mieszkania etc...
+                                                                MIASTO_KOD_POCZTOWY = Mid(wartosc1, InStr(wartosc1, miasto) + miasto.Length).Trim 'reszta numer domu mieszkania etc...
                                                                 FakturyWiersz(4) = MIASTO_KOD_POCZTOWY 'rezta
                                                             Catch
                                                                 ' i counts the slots filled before the exception;
@@ -360,8 +360,8 @@ Public Class Form1
                                                                     MIASTO_KOD_POCZTOWY = Mid(MIASTO_KOD_POCZTOWY, 1, InStr(MIASTO_KOD_POCZTOWY.Trim & " ", " ")).Trim
                                                                     FakturyWiersz(3) = MIASTO_KOD_POCZTOWY 'miasto
                                                                     i += 1
-                                                                    Dim ulica As String = MIASTO_KOD_POCZTOWY
-                                                                    MIASTO_KOD_POCZTOWY = Mid(wartosc1, InStr(wartosc1, ulica) + ulica.Length).Trim 'reszta numer domu mieszkania etc...
+                                                                    Dim miasto As String = MIASTO_KOD_POCZTOWY
+                                                                    MIASTO_KOD_POCZTOWY = Mid(wartosc1, InStr(wartosc1, miasto) + miasto.Length).Trim 'reszta numer domu mieszkania etc...
                                                                     FakturyWiersz(4) = MIASTO_KOD_POCZTOWY
                                                                 Catch
                                                                     If i = 0 Then
