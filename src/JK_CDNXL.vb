@@ -257,22 +257,22 @@ Module JK_CDNXL
 
         Return Wynik
     End Function
-    Private Function dodaj_Poz(ByVal GIDNumer As Integer, ByVal _Val1 As Double, ByVal _Val2 As Double, _Val3 As String, _Data As Date) As Boolean
+    Private Function dodaj_Poz(ByVal GIDNumer As Integer, ByVal _Netto As Double, ByVal _Vat As Double, _Towar As String, _Data As Date) As Boolean
         Dim Wynik As Boolean = True
         ' A zero net amount is skipped, which also keeps the rate division from dividing by zero.
-        If Not _Val1 = 0 Then
+        If Not _Netto = 0 Then
             ' With no item name, a bare VAT line is added through XLDodajVAT. With a name, a
             ' document item is added with quantity 1 and price |net|.
-            If _Val3.Trim = "" Then
+            If _Towar.Trim = "" Then
                     Dim XLVatInfo As New XLVatInfo_20202
                     With XLVatInfo
                         .Wersja = Wersja_API_XL
-                        If Not _Val2 = 0 Then
+                        If Not _Vat = 0 Then
                             ' The rate is stored as percent times 100 and keeps no sign. Net 200
                             ' and VAT 46 give 46*100/200 = 23, so 2300. Net -100 and VAT -23 also
                             ' give 2300. Rates are rounded to whole percent, so a 7.5% ratio is
                             ' stored as 800.
-                            .StawkaPod = 100 * System.Math.Round((_Val2 * 100 / _Val1), 0, System.MidpointRounding.AwayFromZero)
+                            .StawkaPod = 100 * System.Math.Round((_Vat * 100 / _Netto), 0, System.MidpointRounding.AwayFromZero)
                             .FlagaVat = 1
                         Else
                             .StawkaPod = 0
@@ -283,8 +283,8 @@ Module JK_CDNXL
                         .DeklMiesiac = Month(_Data)
                         .DeklRok = Year(_Data)
                         .FlagaNB = "N"
-                        .Wartosc = _Val1
-                        .WartoscVat = _Val2
+                        .Wartosc = _Netto
+                        .WartoscVat = _Vat
                     End With
                     Wynik_XL = XLDodajVAT(GIDNumer, XLVatInfo)
                     If Not Wynik_XL = 0 Then
@@ -295,18 +295,18 @@ Module JK_CDNXL
                     Dim XLDokumentElemInfo As New XLDokumentElemInfo_20202
                     With XLDokumentElemInfo
                         .Wersja = Wersja_API_XL
-                        .TowarNazwa = _Val3
+                        .TowarNazwa = _Towar
                         ' For corrections, the item goes from quantity 0 to quantity 1 at |net|.
                         ' The sign is carried by the correction flag, not by the price.
                         If _Czy_Korekta Then
                             .TypKorekty = 1
                             .IloscPrzed = 0
-                            .CenaPrzed = Math.Abs(_Val1)
+                            .CenaPrzed = Math.Abs(_Netto)
                         End If
                         .Ilosc = 1
-                        .Cena = Math.Abs(_Val1)
-                        If Not _Val2 = 0 Then
-                            .StawkaPod = 100 * System.Math.Round((_Val2 * 100 / _Val1), 0, System.MidpointRounding.AwayFromZero)
+                        .Cena = Math.Abs(_Netto)
+                        If Not _Vat = 0 Then
+                            .StawkaPod = 100 * System.Math.Round((_Vat * 100 / _Netto), 0, System.MidpointRounding.AwayFromZero)
                             .FlagaVAT = 1
                         Else
                             .StawkaPod = 0
