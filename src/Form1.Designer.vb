@@ -30,7 +30,7 @@ Partial Class Form1
         Me.RadioButton2 = New System.Windows.Forms.RadioButton()
         Me.ComboBox_Importuj_Do_Firmy = New System.Windows.Forms.ComboBox()
         Me.Label2 = New System.Windows.Forms.Label()
-        Me.CheckBox_PonijajBezNIPu = New System.Windows.Forms.CheckBox()
+        Me.CheckBox_PomijajBezNIPu = New System.Windows.Forms.CheckBox()
         Me.SuspendLayout()
         '
         '_Form_Opcje
@@ -120,23 +120,23 @@ Partial Class Form1
         Me.Label2.Text = "Importuj do firmy"
         Me.Label2.Visible = False
         '
-        'CheckBox_PonijajBezNIPu
+        'CheckBox_PomijajBezNIPu
         '
-        Me.CheckBox_PonijajBezNIPu.AutoSize = True
-        Me.CheckBox_PonijajBezNIPu.BackColor = System.Drawing.Color.Transparent
-        Me.CheckBox_PonijajBezNIPu.Location = New System.Drawing.Point(43, 186)
-        Me.CheckBox_PonijajBezNIPu.Name = "CheckBox_PonijajBezNIPu"
-        Me.CheckBox_PonijajBezNIPu.Size = New System.Drawing.Size(148, 17)
-        Me.CheckBox_PonijajBezNIPu.TabIndex = 93
-        Me.CheckBox_PonijajBezNIPu.Text = "Pomijaj pozycje bez NIP-u"
-        Me.CheckBox_PonijajBezNIPu.UseVisualStyleBackColor = False
+        Me.CheckBox_PomijajBezNIPu.AutoSize = True
+        Me.CheckBox_PomijajBezNIPu.BackColor = System.Drawing.Color.Transparent
+        Me.CheckBox_PomijajBezNIPu.Location = New System.Drawing.Point(43, 186)
+        Me.CheckBox_PomijajBezNIPu.Name = "CheckBox_PomijajBezNIPu"
+        Me.CheckBox_PomijajBezNIPu.Size = New System.Drawing.Size(148, 17)
+        Me.CheckBox_PomijajBezNIPu.TabIndex = 93
+        Me.CheckBox_PomijajBezNIPu.Text = "Pomijaj pozycje bez NIP-u"
+        Me.CheckBox_PomijajBezNIPu.UseVisualStyleBackColor = False
         '
         'Form1
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(391, 314)
-        Me.Controls.Add(Me.CheckBox_PonijajBezNIPu)
+        Me.Controls.Add(Me.CheckBox_PomijajBezNIPu)
         Me.Controls.Add(Me.ComboBox_Importuj_Do_Firmy)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.RadioButton2)
@@ -155,7 +155,7 @@ Partial Class Form1
         Me.Controls.SetChildIndex(Me.RadioButton2, 0)
         Me.Controls.SetChildIndex(Me.Label2, 0)
         Me.Controls.SetChildIndex(Me.ComboBox_Importuj_Do_Firmy, 0)
-        Me.Controls.SetChildIndex(Me.CheckBox_PonijajBezNIPu, 0)
+        Me.Controls.SetChildIndex(Me.CheckBox_PomijajBezNIPu, 0)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -167,5 +167,5 @@ Partial Class Form1
     Friend WithEvents RadioButton2 As System.Windows.Forms.RadioButton
     Friend WithEvents ComboBox_Importuj_Do_Firmy As System.Windows.Forms.ComboBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents CheckBox_PonijajBezNIPu As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox_PomijajBezNIPu As System.Windows.Forms.CheckBox
 End Class

@@ -564,7 +564,7 @@ Public Class Form1
         Button_Zapisz.Enabled = False
     End Sub
 
-    Private Sub CheckBox_PonijajBezNIPu_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox_PonijajBezNIPu.CheckedChanged
+    Private Sub CheckBox_PomijajBezNIPu_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox_PomijajBezNIPu.CheckedChanged
     End Sub
 
 End Class

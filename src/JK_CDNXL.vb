@@ -32,7 +32,7 @@ Module JK_CDNXL
                     Dim _Nie_Dodawaj As Boolean = False
                     ' When the checkbox is on, rows whose tax ID is empty or "BRAK" are skipped.
                     ' Spaces and dashes are removed before the check.
-                    If Form1.CheckBox_PonijajBezNIPu.Checked = True And (TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim = "" Or TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper = "BRAK") Then
+                    If Form1.CheckBox_PomijajBezNIPu.Checked = True And (TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim = "" Or TraNag_row(0).ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper = "BRAK") Then
                         _Nie_Dodawaj = True
                     End If
                     If _Nie_Dodawaj = False Then

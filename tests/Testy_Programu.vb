@@ -88,7 +88,7 @@ Public Class Testy_Programu
     <Fact>
     Public Sub Pomijanie_pozycji_bez_NIP_u()
         Dim f As Form1 = Start()
-        Na_Ekranie(Sub() f.CheckBox_PonijajBezNIPu.Checked = True)
+        Na_Ekranie(Sub() f.CheckBox_PomijajBezNIPu.Checked = True)
         Wczytaj_Wiersze(f, "", "<NrKontrahenta>-</NrKontrahenta><DowodSprzedazy>1</DowodSprzedazy><K_19>10</K_19><K_20>2.30</K_20>",
                         "<NrKontrahenta>5260001246</NrKontrahenta><DowodSprzedazy>2</DowodSprzedazy><K_19>10</K_19><K_20>2.30</K_20>",
                         "<NrKontrahenta>brak</NrKontrahenta><DowodSprzedazy>3</DowodSprzedazy><K_19>10</K_19><K_20>2.30</K_20>")
