@@ -160,7 +160,7 @@ Public Class Form1
             Tabela_WykonajPolecenie_Baza_Command.Connection = Connection_Baza
             Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 15
             Tabela_WykonajPolecenie_Baza_Command.CommandType = CommandType.Text
-            Tabeal_STAT()
+            Tabela_STAT()
         End If
         ' Any company change disables import until a file is read again. tbl_Faktury itself is not
         ' cleared.

@@ -27,7 +27,7 @@ Public Module Module_JK_Tabele
             Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 15
             Tabela_WykonajPolecenie_Baza_Command.CommandType = CommandType.Text
             _Forma.Tag = True
-            Tabeal_STAT()
+            Tabela_STAT()
         Catch ex As Exception
             JK_Blad("Brak połączenia z bazą danych " & _Serwer_Baza & " na serwerze " & _Serwer & ": " & ex.Message, _Forma)
             _Forma.Tag = False
@@ -51,7 +51,7 @@ Public Module Module_JK_Tabele
     End Function
 
     ' Shows the current server and database in the top strip.
-    Public Sub Tabeal_STAT()
+    Public Sub Tabela_STAT()
         If TypeOf _Forma_Glowna Is Form_Pusta Then CType(_Forma_Glowna, Form_Pusta).TSL_Baza.Text = "Serwer: " & Connection_Baza.DataSource & "   Baza: " & Connection_Baza.Database
     End Sub
 End Module
