@@ -25,10 +25,9 @@ Module JK_CDNXL
     Public _Czy_Korekta As Boolean = False
 
     Public Function JK_XLDodajDoRejestruVAT() As Integer
-        Dim TraNag_row As ArrayList = Nothing
         If LogowanieAutomatyczne_XL() Then
             Try
-                For Each TraNag_row In tbl_Faktury
+                For Each TraNag_row As ArrayList In tbl_Faktury
                     Dim _Nie_Dodawaj As Boolean = False
                     ' When the checkbox is on, rows whose tax ID is empty or "BRAK" are skipped.
                     ' Spaces and dashes are removed before the check.
@@ -150,10 +149,8 @@ Module JK_CDNXL
         End With
         ' XLNowyDokument fills IDDokumentu. Adding items, closing and deleting all use that module
         ' value, not the returned GIDNumer.
-        Dim Wynik As Integer = XLNowyDokument(Sesja_XL, IDDokumentu, _XLNowyDokumentInfo)
-        Wynik_XL = Wynik
-        If Wynik_XL = 0 Then
-        Else
+        Wynik_XL = XLNowyDokument(Sesja_XL, IDDokumentu, _XLNowyDokumentInfo)
+        If Not Wynik_XL = 0 Then
             Form_Status_Dodaj_Opis("#C...błąd dodawania dokumentu do rejestru VAT!", False)
             ' The API code is returned negated. The caller tells success by Wynik_XL = 0.
             Return Wynik_XL * -1
@@ -225,7 +222,6 @@ Module JK_CDNXL
     End Sub
     Public Function JK_XLDodajPozycjeDokumentRejestruVAT(ByVal GIDNumer As Integer, ByVal pom_tab_TraNag_row As ArrayList) As Boolean
         Form_Status_Dodaj_Opis("...dodaję pozycję dokumentu VAT...", False)
-        Dim XLVatInfo As New XLVatInfo_20202
         Dim Wynik As Boolean = True
 
         ' Entries 8 and 9 are always read, so each row needs at least 10 entries. Each later
@@ -258,7 +254,6 @@ Module JK_CDNXL
         Return Wynik
     End Function
     Private Function dodaj_Poz(ByVal GIDNumer As Integer, ByVal _Netto As Double, ByVal _Vat As Double, _Towar As String, _Data As Date) As Boolean
-        Dim Wynik As Boolean = True
         ' A zero net amount is skipped, which also keeps the rate division from dividing by zero.
         If Not _Netto = 0 Then
             ' With no item name, a bare VAT line is added through XLDodajVAT. With a name, a
@@ -324,7 +319,7 @@ Module JK_CDNXL
                     End If
                 End If
         End If
-        Return Wynik
+        Return True
     End Function
     Public Function LogowanieAutomatyczne_XL() As Boolean
         LogowanieAutomatyczne_XL = False
@@ -352,8 +347,7 @@ Module JK_CDNXL
                 .OpeHaslo = Rejestr_Odczytaj("Hasło", False)
                 .TrybWsadowy = 1
             End With
-            Dim Wynik As Integer = XLLogin(XLLoginInfo, Sesja_XL)
-            Wynik_XL = Wynik
+            Wynik_XL = XLLogin(XLLoginInfo, Sesja_XL)
             If Not Wynik_XL = 0 Then
                 Form_Status_Dodaj_Opis("#CBłąd logowania: " & Wynik_XL, False)
                 Return False
@@ -450,7 +444,6 @@ Module JK_CDNXL
                             ' field change failed.
                             Form_Status_Dodaj_Opis("...zamykam kontrahenta...", False)
                             _Wynik_Zmiany = XLZamknijKontrahentaSQL(Sesja_XL, XLModyfikacjaKntSQLInfo)
-                            Dim _OpisBledu As Object = XLModyfikacjaKntSQLInfo.OpisBledu
                             oo()
                         Else
                             Form_Status_Dodaj_Opis("#C...błąd otwarcia kontrahenta do edycji: " & _Wynik_Otwarcia, False)
