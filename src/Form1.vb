@@ -47,7 +47,7 @@ Public Class Form1
         ' This is an exact match on Frm_Nazwa1, with single quotes doubled for the SQL literal.
         ' With several matches the highest Frm_GidNumer wins. With none, NIP, GidNumer_XL and
         ' GidFirma_XL keep their previous values.
-        Dim DT As DataTable = Module_JK_Tabele.Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = '" & Rejestr_Odczytaj("Nazwa firmy", False).ToString().Replace("'", "''") & "')", " Frm_GidNumer DESC", False, 0)
+        Dim DT As DataTable = Module_JK_Tabele.Tabela_Select(" top(1) Frm_GidFirma, Frm_GidNumer, Frm_NIP", "CDN.Firma", "(Frm_Nazwa1 = '" & Rejestr_Odczytaj("Nazwa firmy", False).Replace("'", "''") & "')", " Frm_GidNumer DESC", False, 0)
         If DT.Rows.Count > 0 Then
             ' The NIP is stored without dashes and spaces, e.g. "123-456-32-18" becomes
             ' "1234563218".
@@ -118,7 +118,7 @@ Public Class Form1
 
         ' True only for "Tak" in any letter case, with surrounding spaces ignored. Anything else,
         ' including an empty value, gives False.
-        UstawiajLimit = Rejestr_Odczytaj("Czy ustawiać limit kontrahenta <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
+        UstawiajLimit = Rejestr_Odczytaj("Czy ustawiać limit kontrahenta <Tak/Nie>", False).Trim.ToUpper = "TAK"
     End Sub
 
 
@@ -210,7 +210,7 @@ Public Class Form1
                 Dim tekst As String = sr.ReadToEnd
                 Dim tekst_wiersza As String
                 Dim koniec_wiersza As Integer
-                Dim analiza As String = Rejestr_Odczytaj("Typ kodowania adresu", False).ToString.Trim
+                Dim analiza As String = Rejestr_Odczytaj("Typ kodowania adresu", False).Trim
                 ' This is decided once for the whole file. If any "<tns:" appears, every tag is
                 ' searched with the tns: prefix, otherwise with no prefix.
                 Dim czyZawierastns As Boolean = InStr(tekst, "<tns:") > 0

@@ -36,7 +36,7 @@ Module JK_CDNXL
                     End If
                     If _Nie_Dodawaj = False Then
                         ' Appending "" turns a Nothing document number into an empty string.
-                        Form_Status_Dodaj_Opis("#NRozpoczynam dodawanie nowego dokumentu (" + (TraNag_row(5) & "").ToString + ")...", False)
+                        Form_Status_Dodaj_Opis("#NRozpoczynam dodawanie nowego dokumentu (" + (TraNag_row(5) & "") + ")...", False)
                         Dim _GIDNumer As Integer = JK_XLOddajKontrahenta(TraNag_row)
                         ' -1 comes from a counterparty that could not be created. Every other value is
                         ' treated as a usable GIDNumer.
@@ -76,7 +76,7 @@ Module JK_CDNXL
             .Wersja = Wersja_API_XL
             .Tryb = 2 ' Generowanie intuicyjne
             .GIDFirma = GidFirma_XL
-            .Rejestr = Rejestr_Odczytaj("Rejestr VAT", False).ToString.Trim.ToUpper
+            .Rejestr = Rejestr_Odczytaj("Rejestr VAT", False).Trim.ToUpper
             Dim _JestPlusemDokument As Boolean = True
 
             ' This is reset for every row because it is module level and dodaj_Poz reads it for
@@ -142,8 +142,8 @@ Module JK_CDNXL
 
             .Struktura = 0
             .NB = "N"
-            .DokumentObcy = (pom_tab_TraNag_row(5) & "").ToString
-            .Forma = Rejestr_Odczytaj("Forma płatności <20 - przelew / 10 - gotówka>", False).ToString
+            .DokumentObcy = pom_tab_TraNag_row(5) & ""
+            .Forma = Rejestr_Odczytaj("Forma płatności <20 - przelew / 10 - gotówka>", False)
             .Opis = "Dokument pochodzący z pliku: " + FileName
 
         End With
@@ -334,8 +334,8 @@ Module JK_CDNXL
 
            ' Both current-directory settings are set to the configured XL path before XLLogin is
            ' called.
-           System.Environment.CurrentDirectory = Rejestr_Odczytaj("Ścieżka do XL-a", False).ToString.Trim
-            My.Computer.FileSystem.CurrentDirectory = Rejestr_Odczytaj("Ścieżka do XL-a", False).ToString.Trim
+           System.Environment.CurrentDirectory = Rejestr_Odczytaj("Ścieżka do XL-a", False).Trim
+            My.Computer.FileSystem.CurrentDirectory = Rejestr_Odczytaj("Ścieżka do XL-a", False).Trim
             Sesja_XL = 0
             Wynik_XL = 0
             Dim XLLoginInfo As New XLLoginInfo_20202
