@@ -34,7 +34,6 @@ Public Class XLModyfikacjaKntSQLInfo_20202
     Public GIDTyp As Integer
     Public NazwaPola As String
     Public Wartosc As String
-    Public OpisBledu As String
 End Class
 
 Public Class XLDokumentNagInfo_20202

@@ -75,16 +75,11 @@ Public Class cdn_api
         If Not Sesje.TryGetValue(Sesja, pol) Then Return -1
         If Info Is Nothing Then Return 1
         Try
-            If CInt(Skalar(pol, "SELECT COUNT(*) FROM CDN.KntKarty WHERE Knt_GIDNumer = @g", "@g", Info.GIDNumer)) = 0 Then
-                Info.OpisBledu = "Nie znaleziono kontrahenta o numerze " & Info.GIDNumer
-                Return 2
-            End If
+            If CInt(Skalar(pol, "SELECT COUNT(*) FROM CDN.KntKarty WHERE Knt_GIDNumer = @g", "@g", Info.GIDNumer)) = 0 Then Return 2
         Catch ex As SqliteException
-            Info.OpisBledu = ex.Message
             Return BladPliku
         End Try
         OtwarteKarty.Add(Sesja & ":" & Info.GIDNumer)
-        Info.OpisBledu = ""
         Return 0
     End Function
 
@@ -92,10 +87,7 @@ Public Class cdn_api
         Dim pol As SqliteConnection = Nothing
         If Not Sesje.TryGetValue(Sesja, pol) Then Return -1
         If Info Is Nothing Then Return 1
-        If Not OtwarteKarty.Contains(Sesja & ":" & Info.GIDNumer) Then
-            Info.OpisBledu = "Kontrahent nie jest otwarty do edycji"
-            Return 6
-        End If
+        If Not OtwarteKarty.Contains(Sesja & ":" & Info.GIDNumer) Then Return 6
         ' Only these fields may be changed; the column name comes from this list, never from the info.
         Dim kolumna As String
         Dim wartosc As Object = Info.Wartosc
@@ -103,36 +95,25 @@ Public Class cdn_api
             Case "LimitTerminowy" : kolumna = "Knt_LimitTerminowy"
             Case "MaxLimitWart" : kolumna = "Knt_MaxLimitWart"
             Case "MaxDniPoTerminie" : kolumna = "Knt_MaxDniPoTerminie"
-            Case Else
-                Info.OpisBledu = "Nieznane pole: " & Info.NazwaPola
-                Return 1
+            Case Else : Return 1
         End Select
         If kolumna <> "Knt_MaxLimitWart" Then
             Dim liczba As Integer
-            If Not Integer.TryParse(Info.Wartosc, NumberStyles.Integer, CultureInfo.InvariantCulture, liczba) Then
-                Info.OpisBledu = "Błędna wartość pola " & Info.NazwaPola & ": " & Info.Wartosc
-                Return 1
-            End If
+            If Not Integer.TryParse(Info.Wartosc, NumberStyles.Integer, CultureInfo.InvariantCulture, liczba) Then Return 1
             wartosc = liczba
         End If
         Try
             Wykonaj(pol, "UPDATE CDN.KntKarty SET " & kolumna & " = @w WHERE Knt_GIDNumer = @g", "@w", wartosc, "@g", Info.GIDNumer)
         Catch ex As SqliteException
-            Info.OpisBledu = ex.Message
             Return BladPliku
         End Try
-        Info.OpisBledu = ""
         Return 0
     End Function
 
     Public Shared Function XLZamknijKontrahentaSQL(ByVal Sesja As Integer, ByVal Info As XLModyfikacjaKntSQLInfo_20202) As Integer
         If Not Sesje.ContainsKey(Sesja) Then Return -1
         If Info Is Nothing Then Return 1
-        If Not OtwarteKarty.Remove(Sesja & ":" & Info.GIDNumer) Then
-            Info.OpisBledu = "Kontrahent nie jest otwarty do edycji"
-            Return 6
-        End If
-        Info.OpisBledu = ""
+        If Not OtwarteKarty.Remove(Sesja & ":" & Info.GIDNumer) Then Return 6
         Return 0
     End Function
 
